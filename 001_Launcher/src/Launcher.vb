@@ -464,6 +464,8 @@ Module Launcher
                     ' 挿入及び移動
                     TagNaiyouIdou(hTarget, hTarget + 1)
                 Next
+                ' ais1タグが後ろにある場合はその位置も一つ前詰め
+                If ais1TagIx > accessmakerTagIx Then ais1TagIx = ais1TagIx - 1
                 ' 最終タグの消去
                 TagNaiyouDelete(9)
 
@@ -676,12 +678,12 @@ Module Launcher
     ''' 関数名  ：DocSave
     ''' 機能    ：構成体をファイルに保存する
     ''' ******************************************************************
-    Public Sub DocSave()
+    Public Sub DocSave(Optional ByVal hPath As String = Nothing)
         '///////////////////////////////////////////////////////////////
-        '   ファイルに書き込む
+        '   ファイルに書き込む（パス省略時は構成ファイル）
         '///////////////////////////////////////////////////////////////
         Try
-            doc.Save(appConfigPath)
+            doc.Save(If(hPath, appConfigPath))
         Catch ex As Exception
             ' Save errors are only reported, never rethrown; callers go on as if the file were
             ' written.

@@ -1,6 +1,11 @@
 Imports Microsoft.Win32
 Imports System.IO
 Module ReleaseNoteUpdater
+	' アップデートの起動
+	Sub Main()
+		RunUpdate()
+	End Sub
+
 	<STAThread()>
 	Sub RunUpdate()
 		Dim reg As RegistryKey
