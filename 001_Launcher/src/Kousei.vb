@@ -45,8 +45,8 @@ Module Kousei
         Dim hJx As Integer
 
         ' 変数部の初期化
-        For hJx = 0 To 9
-            TagNaiyouDelete(hJx)
+        For hTagIx As Integer = 0 To 9
+            TagNaiyouDelete(hTagIx)
         Next
         flasmmakerTagUmu = False
         accessmakerTagUmu = False
