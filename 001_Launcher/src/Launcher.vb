@@ -585,7 +585,7 @@ Module Launcher
                 Call GetArguments(hFileName, hOnlyFilename, hArguments)
                 Ret = SHGetFileInfo(hOnlyFilename, 0, shfi, _
                             System.Runtime.InteropServices.Marshal.SizeOf(shfi), _
-                            SHGFI_SYSICONINDEX & SHGFI_ICON Or SHGFI_LARGEICON)
+                            SHGFI_SYSICONINDEX Or SHGFI_ICON Or SHGFI_LARGEICON)
 
                 ' アイコンを取り出す
                 If Not (Ret.Equals(IntPtr.Zero)) Then

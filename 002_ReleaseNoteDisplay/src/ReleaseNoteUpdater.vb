@@ -29,6 +29,7 @@ Module ReleaseNoteUpdater
 					Catch ex2 As Exception
 					End Try
 				Else
+					reg.Close()
 					MessageBox.Show("製品がインストールされていません" & vbCr & "製品をインストールした後、アップデートを行って下さい", "アップデートできませんでした", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 				End If
 			Catch ex3 As Exception
@@ -50,8 +51,11 @@ Module ReleaseNoteUpdater
 
 		Try
 
-			' スタートメニュー上のショートカットの削除
-			File.Delete("C:\Documents and Settings\All Users\スタート メニュー\プログラム\SHARP NEXTONE FLASMMAKER\FLASMMAKER.lnk")
+			Try
+				' スタートメニュー上のショートカットの削除
+				File.Delete("C:\Documents and Settings\All Users\スタート メニュー\プログラム\SHARP NEXTONE FLASMMAKER\FLASMMAKER.lnk")
+			Catch exS As Exception
+			End Try
 
 			' A failed delete skips only the remaining deletes, not the registry and launcher
 			' steps.
@@ -75,8 +79,12 @@ Module ReleaseNoteUpdater
 
 			Call IniFileHenkan(installdir)
 
-			System.Diagnostics.Process.Start("Release.txt")
+			Try
+				System.Diagnostics.Process.Start("Release.txt")
+			Catch ex2 As Exception
+			End Try
 		Catch ex As Exception
+			MessageBox.Show(ex.Message, "アップデートできませんでした", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 		End Try
 	End Sub
 
@@ -134,6 +142,7 @@ Module ReleaseNoteUpdater
 			DocSave(hIni)
 		Catch ex1 As IO.FileNotFoundException
 		Catch ex As Exception
+			Throw
 		End Try
 	End Sub
 End Module
