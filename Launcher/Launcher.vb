@@ -134,9 +134,8 @@ Module Launcher
                 ' アイコン画像をセットする
                 IconImageSet()
                 ' ランチャーフォーム起動 
-                Dim Form_Launcher_Instance = New Form_Launcher
                 ' Blocks until the launcher form closes.
-                System.Windows.Forms.Application.Run(Form_Launcher_Instance)
+                System.Windows.Forms.Application.Run(New Form_Launcher)
             Catch ex As IO.FileNotFoundException
                 MsgBox("構成ファイル " + appConfigPath + " が存在しません。", MsgBoxStyle.Critical)
             Catch ex As Exception
@@ -175,8 +174,7 @@ Module Launcher
         ElseIf hRegRead = "0" Then
             ' シリアルNo未設定の場合
             ' シリアルNo入力フォームを起動
-            Dim Form_SerialNoIn_Instance = New Form_SerialNoIn
-            System.Windows.Forms.Application.Run(Form_SerialNoIn_Instance)
+            System.Windows.Forms.Application.Run(New Form_SerialNoIn)
 
             ' The serial form has closed by now. Only "1" counts as registered; "0", empty or any
             ' other value gives 0.

@@ -101,9 +101,7 @@ Module ReleaseNoteUpdater
 			' unchanged.
 			For r1 = 0 To 9
 				For r2 = 0 To 9
-					Dim str As String
-					str = kousei_tag_programid(r1, r2)
-					Select Case str
+					Select Case kousei_tag_programid(r1, r2)
 						Case "..\ebooks\ebook1\ebook1.exe"
 							kousei_tag_programid(r1, r2) = hInstalldir & "ebooks\ebook1\ebook1.exe"
 						Case "..\ebooks\ebook2\ebook2.exe"
@@ -118,9 +116,7 @@ Module ReleaseNoteUpdater
 
 			For r1 = 0 To 9
 				For r2 = 0 To 9
-					Dim str As String
-					str = kousei_tag_programicon(r1, r2)
-					Select Case str
+					Select Case kousei_tag_programicon(r1, r2)
 						Case "Icon\flasm_icon04.png"
 							' Icon paths were relative to the Launcher folder, so that folder is
 							' part of the prefix.
