@@ -87,7 +87,7 @@ Public Class Form_Launcher
         Try
             Process.Start(hFilename, String.Join(" ", hArguments))
         Catch ex As Exception
-            MsgBox(hFilename & Chr(13) & "を起動できませんでした。" & Chr(13) & ex.Message, MsgBoxStyle.Exclamation)
+            MsgBox(hFilename & vbCr & "を起動できませんでした。" & vbCr & ex.Message, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 

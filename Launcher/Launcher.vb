@@ -400,7 +400,7 @@ Module Launcher
                 Else
                     ' すでにタグが10個登録されている場合
                     ' flasmmakerのタグは追加出来ない
-                    MsgBox("すでにタグが" & Format(10, "00") & "個登録されているため" & Chr(13) & _
+                    MsgBox("すでにタグが10個登録されているため" & vbCr & _
                             "FLASMMAKERのタグは追加できませんでした。", MsgBoxStyle.Exclamation, "タグの自動追加")
                 End If
             End If
@@ -686,8 +686,8 @@ Module Launcher
             ' Save errors are only reported, never rethrown; callers go on as if the file were
             ' written.
             If Err.Number = 5 Then
-                MsgBox("ランチャーの設定を保存することができませんでした。" & Chr(13) & _
-                       Directory.GetCurrentDirectory & "\Launcher.ini" & Chr(13) & _
+                MsgBox("ランチャーの設定を保存することができませんでした。" & vbCr & _
+                       Directory.GetCurrentDirectory & "\Launcher.ini" & vbCr & _
                        "が読み取り専用になっているか又は更新権限がありません。", MsgBoxStyle.Exclamation)
             Else
                 MsgBox(Err.Description)

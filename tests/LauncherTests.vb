@@ -70,7 +70,7 @@ Public Class LauncherTests
         Dim hDir = Install("1")
         Dim hTags() As String = Enumerable.Range(1, 10).Select(Function(i) "T" & i & ",01").ToArray()
         IniKaku(Path.Combine(hDir, "Launcher", "Launcher.ini"), hTags)
-        Assert.Equal({"すでにタグが10個登録されているため" & Chr(13) & "FLASMMAKERのタグは追加できませんでした。", "ランチャー"},
+        Assert.Equal({"すでにタグが10個登録されているため" & vbCr & "FLASMMAKERのタグは追加できませんでした。", "ランチャー"},
                      Jikkou(AddressOf main).ToArray())
         Assert.Equal(hTags.Select(Function(t) t.Split(","c)(0)), Titles(appConfigPath))
     End Sub
@@ -129,7 +129,7 @@ Public Class LauncherTests
                 Click(hPict(1))
             End Sub)
         Assert.Equal("first second", File.ReadAllText(Path.Combine(hDir, "out")).Trim())
-        Assert.StartsWith("http://www.product-site.example" & Chr(13) & "を起動できませんでした。", hHyouji(0))
+        Assert.StartsWith("http://www.product-site.example" & vbCr & "を起動できませんでした。", hHyouji(0))
         Assert.Equal("ランチャー", hHyouji(1))
     End Sub
 
